@@ -12,7 +12,7 @@ Module modExcel
             ' Searching backwards from A1 wraps round to the end of the sheet, so the first match
             ' is the bottom-most row that holds a value.
             Return Sheet.Cells.Find("*",
-                                    After:=Sheet("A1"),
+                                    After:=Sheet.Range("A1"),
                                     LookAt:=Excel.XlLookAt.xlPart,
                                     LookIn:=Excel.XlFindLookIn.xlValues,
                                     SearchOrder:=Excel.XlSearchOrder.xlByRows,
@@ -35,7 +35,7 @@ Module modExcel
             ' Same backward search ordered by columns, so the first match is the right-most column
             ' that holds a value.
             Return Sheet.Cells.Find("*",
-                                    After:=Sheet("A1"),
+                                    After:=Sheet.Range("A1"),
                                     LookAt:=Excel.XlLookAt.xlPart,
                                     LookIn:=Excel.XlFindLookIn.xlValues,
                                     SearchOrder:=Excel.XlSearchOrder.xlByColumns,
