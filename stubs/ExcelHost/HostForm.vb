@@ -29,7 +29,12 @@ Public Class HostForm
                     Else
                         Dim Button As New Button With {.Text = RibbonButton.Label, .AutoSize = True}
                         AddHandler Button.Click, Sub()
-                                                     RibbonButton.PerformClick()
+                                                     ' As the add-in runtime does, an error that the add-in lets out is shown.
+                                                     Try
+                                                         RibbonButton.PerformClick()
+                                                     Catch ex As Exception
+                                                         MessageBox.Show(ex.Message, "Add-in error")
+                                                     End Try
                                                      ShowSheet()
                                                  End Sub
                         RibbonPanel.Controls.Add(Button)
