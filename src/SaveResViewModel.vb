@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class SaveResViewModel
     Public Property FileName As String
-    Public Property SaveOption As ExcelResxRibbon.enumSaveOptions = ExcelResxRibbon.enumSaveOptions.NewFile
+    Public Property SaveOption As ExcelResxRibbon.enumSaveOptions
     Public ReadOnly Property Cultures As New List(Of CultureEx)
 
     Public Sub AddLanguage(ByVal LocaleId As UInt32, ByVal IsSelected As Boolean, ByVal Column As Integer)
