@@ -35,7 +35,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Sub New()
             Worksheets = New Sheets(Me)
-            Worksheets.Add().Name = "Sheet1"
+            Worksheets.Add()
         End Sub
 
         Public ReadOnly Property Sheets As Sheets
