@@ -480,7 +480,7 @@ Partial Public Class ExcelResxRibbon
             ResxSheet.Cells(3, CurCol).HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignLeft
             ResxSheet.Columns(CurCol).ColumnWidth = 50
 
-            If True Then
+            Using rsrxr
                 Dim renum As System.Collections.IDictionaryEnumerator
                 renum = rsrxr.GetEnumerator
                 While renum.MoveNext
@@ -531,7 +531,7 @@ Partial Public Class ExcelResxRibbon
                         ResxSheet.Cells(CurRow, CurCol) = value
                     End If
                 End While
-            End If
+            End Using
         End If
     End Sub
 
