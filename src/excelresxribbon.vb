@@ -568,8 +568,6 @@ Partial Public Class ExcelResxRibbon
         Dim matches As System.Text.RegularExpressions.Match
 
         Dim BaseName As String = Nothing         ' name as in /sheet1/
-        Dim NeutralFileName As String = Nothing  ' full path and file name of the neutral resx 
-        Dim LineMap As New Dictionary(Of String, Integer)
 
         matches = mRegExNeutralResx.Match(FileNameOnly)
         If matches.Success Then
@@ -578,9 +576,8 @@ Partial Public Class ExcelResxRibbon
         Else
             matches = mRegExResFile.Match(FileNameOnly)
             If matches.Success Then
-                ' is a localised resx file, find the neutral one
+                ' is a localised resx file
                 BaseName = matches.Groups("basename").Value
-                NeutralFileName = String.Format("{0}\{1}.resx", PathOnly, BaseName)
             Else
                 Windows.Forms.MessageBox.Show("This is not a resx file", "ExcelResx", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Exclamation)
             End If
