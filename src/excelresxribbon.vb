@@ -414,10 +414,7 @@ Partial Public Class ExcelResxRibbon
             ' First read the neutral version
 
             If System.IO.File.Exists(NeutralFileName) Then
-                Dim cin As System.Globalization.CultureInfo
-                cin = System.Globalization.CultureInfo.InvariantCulture
-
-                ReadSingleResxFileIntoWorksheet(NeutralFileName, ResxSheet, cin, LineMap, NextFreeCol, NextFreeRow)
+                ReadSingleResxFileIntoWorksheet(NeutralFileName, ResxSheet, System.Globalization.CultureInfo.InvariantCulture, LineMap, NextFreeCol, NextFreeRow)
             End If
 
             ' Now load all culture-specific versions
@@ -517,18 +514,17 @@ Partial Public Class ExcelResxRibbon
                             ResxSheet.Cells(CurRow, 1) = Key
                         End If
 
-                        Dim value = nodeValue
                         ' Excel treats a leading apostrophe as a hidden text marker and a leading
                         ' "=" as the start of a formula, so one more apostrophe is put in front.
                         ' "'abc" is written as "''abc", and the cell then shows "'abc" and returns
                         ' it as its Text.
-                        If value.StartsWith("'"c) OrElse value.StartsWith("="c) Then
-                            value = "'"c & value
+                        If nodeValue.StartsWith("'"c) OrElse nodeValue.StartsWith("="c) Then
+                            nodeValue = "'"c & nodeValue
                         End If
                         ' The text format must be set before the value is assigned, or Excel turns
                         ' entries such as "007" or "1/2" into a number or a date.
                         ResxSheet.Cells(CurRow, CurCol).NumberFormat = "@"
-                        ResxSheet.Cells(CurRow, CurCol) = value
+                        ResxSheet.Cells(CurRow, CurCol) = nodeValue
                     End If
                 End While
             End Using
