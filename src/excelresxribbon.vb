@@ -16,7 +16,7 @@ Partial Public Class ExcelResxRibbon
     ''' The base name is greedy and the culture part is letters and hyphens. "Form1.de-DE.resx"
     ''' gives "Form1" and "de-DE"; "A.B.fr.resx" gives "A.B" and "fr".
     ''' </summary>
-    Private mRegExResFile As New System.Text.RegularExpressions.Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx", Text.RegularExpressions.RegexOptions.IgnoreCase)
+    Private mRegExCultureResx As New System.Text.RegularExpressions.Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx", Text.RegularExpressions.RegexOptions.IgnoreCase)
 
     Private Sub btOpenResxFile_Click(sender As System.Object, e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btOpenResxFile.Click
         Try
@@ -195,7 +195,7 @@ Partial Public Class ExcelResxRibbon
                     If culture.IsSelected Then
                         For CurRow = 4 To last_row
                             Dim resId As UInt32?
-                            Dim resIdObj
+                            Dim resText
                             ' An ID cell that is empty or not an unsigned number makes this row be
                             ' skipped instead of stopping the save.
                             Try
@@ -203,15 +203,15 @@ Partial Public Class ExcelResxRibbon
                             Catch ex As Exception
                                 resId = Nothing
                             End Try
-                            resIdObj = wks.Cells(CurRow, culture.Column).Text
+                            resText = wks.Cells(CurRow, culture.Column).Text
                             ' Empty cells are not added, so a missing translation is absent from
                             ' the file rather than saved as an empty string.
-                            If resId.HasValue AndAlso Not String.IsNullOrEmpty(resIdObj) Then
+                            If resId.HasValue AndAlso Not String.IsNullOrEmpty(resText) Then
                                 Dim resStr As New ResFileUtil.ResString
 
                                 resStr.ResId = resId
                                 resStr.LocaleId = culture.LocaleId
-                                resStr.Text = resIdObj
+                                resStr.Text = resText
 
                                 res.Strings.Add(resStr)
                             End If
@@ -386,7 +386,7 @@ Partial Public Class ExcelResxRibbon
             BaseName = matches.Groups("basename").Value
             NeutralFileName = FileName
         Else
-            matches = mRegExResFile.Match(FileNameOnly)
+            matches = mRegExCultureResx.Match(FileNameOnly)
             If matches.Success Then
                 ' is a localised resx file, find the neutral one
                 BaseName = matches.Groups("basename").Value
@@ -421,7 +421,7 @@ Partial Public Class ExcelResxRibbon
 
             For Each fI As String In System.IO.Directory.GetFiles(Path)
                 Dim FileNameOnly2 = System.IO.Path.GetFileName(fI)
-                matches = mRegExResFile.Match(FileNameOnly2)
+                matches = mRegExCultureResx.Match(FileNameOnly2)
                 If matches.Success Then
                     ' {Basename}.xx[-xx].resx
                     If String.Compare(matches.Groups("basename").Value, BaseName, True) = 0 Then
@@ -570,7 +570,7 @@ Partial Public Class ExcelResxRibbon
             ' This is the neutral file
             BaseName = matches.Groups("basename").Value
         Else
-            matches = mRegExResFile.Match(FileNameOnly)
+            matches = mRegExCultureResx.Match(FileNameOnly)
             If matches.Success Then
                 ' is a localised resx file
                 BaseName = matches.Groups("basename").Value
@@ -591,7 +591,7 @@ Partial Public Class ExcelResxRibbon
             While CurCol <= LastCol
                 ' Every column from 2 to the last becomes its own file, overwriting any file of
                 ' the same name.
-                SaveSingleResxFileIntoWorksheet(PathOnly, BaseName, ResxSheet, CurCol)
+                SaveSingleResxFileFromWorksheet(PathOnly, BaseName, ResxSheet, CurCol)
                 CurCol += 1
             End While
         End If
@@ -607,7 +607,7 @@ Partial Public Class ExcelResxRibbon
     ''' <remarks>
     ''' Will overwrite if the file already exists!
     ''' </remarks>
-    Private Sub SaveSingleResxFileIntoWorksheet(ResxPath As String,
+    Private Sub SaveSingleResxFileFromWorksheet(ResxPath As String,
                                                 BaseName As String,
                                                 ResxSheet As Microsoft.Office.Interop.Excel.Worksheet,
                                                 Col As Integer)
@@ -661,22 +661,22 @@ Partial Public Class ExcelResxRibbon
     Private Function GetWorksheetForBaseName(BaseName As String) As Microsoft.Office.Interop.Excel.Worksheet
         Dim wb As Microsoft.Office.Interop.Excel.Workbook
         wb = Globals.ThisAddIn.Application.ActiveWorkbook
-        Dim resx As Microsoft.Office.Interop.Excel.Worksheet = Nothing
-        For Each Res As Microsoft.Office.Interop.Excel.Worksheet In wb.Sheets
+        Dim ResxSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
+        For Each Sheet As Microsoft.Office.Interop.Excel.Worksheet In wb.Sheets
             ' Sheet names are compared without case, since Excel treats names that differ only in
             ' case as the same.
-            If (StrComp(Res.Name, BaseName, vbTextCompare) = 0) Then
-                resx = Res
+            If (StrComp(Sheet.Name, BaseName, vbTextCompare) = 0) Then
+                ResxSheet = Sheet
                 Exit For
             End If
         Next
-        If (resx Is Nothing) Then
-            resx = wb.Worksheets.Add
+        If (ResxSheet Is Nothing) Then
+            ResxSheet = wb.Worksheets.Add
             ' Excel rejects sheet names longer than 31 characters or containing characters such as
             ' "/" or "?", so such a base name fails here.
-            resx.Name = BaseName
+            ResxSheet.Name = BaseName
         End If
-        Return resx
+        Return ResxSheet
     End Function
 
     Private Sub btHelp_Click(sender As System.Object, e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btHelp.Click
