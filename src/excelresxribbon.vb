@@ -419,15 +419,15 @@ Partial Public Class ExcelResxRibbon
 
             ' Now load all culture-specific versions
 
-            For Each fI As String In System.IO.Directory.GetFiles(Path)
-                Dim FileNameOnly2 = System.IO.Path.GetFileName(fI)
-                matches = mRegExCultureResx.Match(FileNameOnly2)
+            For Each FolderFile As String In System.IO.Directory.GetFiles(Path)
+                Dim FolderFileNameOnly = System.IO.Path.GetFileName(FolderFile)
+                matches = mRegExCultureResx.Match(FolderFileNameOnly)
                 If matches.Success Then
                     ' {Basename}.xx[-xx].resx
                     If String.Compare(matches.Groups("basename").Value, BaseName, True) = 0 Then
                         Dim LanguageCode As String = matches.Groups("culture").Value
-                        Dim cin As New System.Globalization.CultureInfo(LanguageCode)
-                        ReadSingleResxFileIntoWorksheet(fI, ResxSheet, cin, LineMap, NextFreeCol, NextFreeRow)
+                        Dim ci As New System.Globalization.CultureInfo(LanguageCode)
+                        ReadSingleResxFileIntoWorksheet(FolderFile, ResxSheet, ci, LineMap, NextFreeCol, NextFreeRow)
                     End If
                 Else
                     ' Not one of our resx files, do nothing
@@ -447,7 +447,7 @@ Partial Public Class ExcelResxRibbon
                                                 LineMap As Dictionary(Of String, Integer),
                                                 ByRef NextFreeCol As Integer,
                                                 ByRef NextFreeRow As Integer)
-        Dim rsrxr As System.Resources.IResourceReader
+        Dim RsxReader As System.Resources.IResourceReader
         ' Entries with a mimetype attribute hold serialized objects. Their names are collected
         ' first so those nodes are skipped before GetValue is ever called. The set ignores case,
         ' so a string entry whose name differs from such an entry only in case is skipped too.
@@ -455,8 +455,8 @@ Partial Public Class ExcelResxRibbon
 
         ' With UseResXDataNodes the enumerator yields ResXDataNode objects without creating their
         ' values, so the type can be checked before any value is read.
-        rsrxr = New System.Resources.ResXResourceReader(FileName) With {.UseResXDataNodes = True}
-        If Not rsrxr Is Nothing Then
+        RsxReader = New System.Resources.ResXResourceReader(FileName) With {.UseResXDataNodes = True}
+        If Not RsxReader Is Nothing Then
             ' The column is taken even if the file yields no strings, which leaves a column with
             ' headers only.
             Dim CurCol As Integer = NextFreeCol
@@ -477,9 +477,9 @@ Partial Public Class ExcelResxRibbon
             ResxSheet.Cells(3, CurCol).HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignLeft
             ResxSheet.Columns(CurCol).ColumnWidth = 50
 
-            Using rsrxr
+            Using RsxReader
                 Dim renum As System.Collections.IDictionaryEnumerator
-                renum = rsrxr.GetEnumerator
+                renum = RsxReader.GetEnumerator
                 While renum.MoveNext
                     Dim de = CType(renum.Current, System.Collections.DictionaryEntry)
                     Dim node = TryCast(de.Value, System.Resources.ResXDataNode)
