@@ -10,7 +10,7 @@ Module modRcFile
     ''' <param name="FileName">Name of the *.rc file.</param>
     ''' <param name="ResSheet">The Excel sheet to use for the table.</param>
     Public Sub ReadRcFile(ByVal FileName As String, ByVal Resource_h As String, ByVal ResSheet As Excel.Worksheet)
-        Dim l As Integer  ' Column
+        Dim column As Integer
         Dim Delimiters() As Char = {" "c}
         Dim line As String
         Dim SubLine As String
@@ -65,27 +65,27 @@ Module modRcFile
                                 ' Several LANGUAGE sections with the same LCID share one column,
                                 ' so their tables merge into it.
                                 If LanguageColumn.ContainsKey(LcId) Then
-                                    l = LanguageColumn(LcId)
+                                    column = LanguageColumn(LcId)
                                 Else
-                                    l = NextCol
+                                    column = NextCol
                                     NextCol = NextCol + 1
-                                    LanguageColumn.Add(LcId, l)
+                                    LanguageColumn.Add(LcId, column)
 
                                     ' LCID 0 gets no culture lookup. Row 3 still holds 0, so
                                     ' export can find this column by LCID.
                                     If LcId = 0 Then
-                                        ResSheet.Cells(1, l) = "Neutral"
-                                        ResSheet.Cells(2, l) = ""
-                                        ResSheet.Cells(3, l) = 0
+                                        ResSheet.Cells(1, column) = "Neutral"
+                                        ResSheet.Cells(2, column) = ""
+                                        ResSheet.Cells(3, column) = 0
                                     Else
                                         Dim Culture As New System.Globalization.CultureInfo(LcId)
-                                        ResSheet.Cells(1, l) = Culture.DisplayName
-                                        ResSheet.Cells(2, l) = Culture.IetfLanguageTag
-                                        ResSheet.Cells(3, l) = Culture.LCID
+                                        ResSheet.Cells(1, column) = Culture.DisplayName
+                                        ResSheet.Cells(2, column) = Culture.IetfLanguageTag
+                                        ResSheet.Cells(3, column) = Culture.LCID
                                     End If
 
-                                    ResSheet.Cells(3, l).HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
-                                    ResSheet.Columns(l).ColumnWidth = 50
+                                    ResSheet.Cells(3, column).HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
+                                    ResSheet.Columns(column).ColumnWidth = 50
                                 End If
 
                             Case "STRINGTABLE"
@@ -153,8 +153,8 @@ Module modRcFile
                                     End If
                                     ' Text format keeps strings that look like numbers, such as
                                     ' "007", as typed.
-                                    ResSheet.Cells(r, l).NumberFormat = "@"
-                                    ResSheet.Cells(r, l) = Value
+                                    ResSheet.Cells(r, column).NumberFormat = "@"
+                                    ResSheet.Cells(r, column) = Value
                                 End If
 
                         End Select
