@@ -302,10 +302,9 @@ Module modRcFile
         End If
 
         ' Sort the IDs
-        Dim RowList As List(Of Integer) = IdToRowMap.Keys.ToList()
         ' Ascending order keeps each group of 16 IDs together, so ExportStringTable opens one
         ' block per group.
-        Dim SortedIdList As List(Of Integer) = RowList.OrderBy(Function(p) p).ToList()
+        Dim SortedIdList As List(Of Integer) = IdToRowMap.Keys.OrderBy(Function(p) p).ToList()
 
         ' Get a list of all available languages.
         Dim LanguageWritten As New Dictionary(Of Integer, Boolean)
@@ -463,7 +462,6 @@ WriteLn:
     ''' still hold the last path tried.
     ''' </summary>
     Public Function LookForResourseH(ByVal RcFileName As String, ByRef ResHFile As String) As Boolean
-        Dim Delimiters() As Char = {" "c}
         Dim line As String
 
         Dim rx = New Regex("\s*#include\s+""(?<file>[^""]+)""")
