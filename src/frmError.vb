@@ -105,7 +105,7 @@ Partial Friend Class frmError
 
         Try
             If saveFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                Dim myStream As System.IO.FileStream = CType(saveFileDialog.OpenFile(), System.IO.FileStream)
+                Dim myStream As System.IO.Stream = saveFileDialog.OpenFile()
                 Dim sw As New System.IO.StreamWriter(myStream)
                 sw.Write(Me.ReportString)
                 ' Closing the writer flushes it before the stream is closed. Without this the
